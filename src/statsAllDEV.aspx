@@ -1,0 +1,11 @@
+<%@ Page Title="" Language="VB" MasterPageFile="~/editor/builder/mp_popup.master" AutoEventWireup="false" CodeFile="statsAllDEV.aspx.vb" Inherits="editor_stats_statsAllDEV" ValidateRequestMode="Disabled" %>
+<asp:Content ContentPlaceHolderID="cph_01" runat="server">
+    <style>
+        .div_table { display:table; width:100%; }
+        .div_table_cell { display:table-cell; vertical-align:top; }
+    </style>
+    <div class="div_table">
+        <div class="div_table_cell"><telerik:RadGrid runat="server" ID="rGrid" /></div>
+        <div class="div_table_cell"><div runat="server" id="div_chart" style="width:97%; height:600px; margin:0 auto;"></div></div>
+    </div>
+</asp:Content>
