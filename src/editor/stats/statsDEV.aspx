@@ -1,4 +1,4 @@
-<%@ Page Title="" Language="VB" MasterPageFile="~/editor/builder/mp_popup.master" AutoEventWireup="false" CodeFile="statsDEV.aspx.vb" Inherits="editor_stats_statsDEV" ValidateRequestMode="Disabled" %>
+<%@ Page Title="" Language="VB" MasterPageFile="~/editor/builder/mp_popup.master" AutoEventWireup="false" CodeBehind="statsDEV.aspx.vb" Inherits="editor_stats_statsDEV" %>
 <asp:Content ContentPlaceHolderID="cph_01" runat="server">
     <style>
         .div_table { display:table; width:100%; }

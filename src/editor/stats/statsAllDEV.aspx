@@ -1,4 +1,4 @@
-<%@ Page Title="" Language="VB" MasterPageFile="~/editor/builder/mp_popup.master" AutoEventWireup="false" CodeFile="statsAllDEV.aspx.vb" Inherits="editor_stats_statsAllDEV" ValidateRequestMode="Disabled" %>
+<%@ Page Title="" Language="VB" MasterPageFile="~/editor/builder/mp_popup.master" AutoEventWireup="false" CodeBehind="statsAllDEV.aspx.vb" Inherits="editor_stats_statsAllDEV" %>
 <asp:Content ContentPlaceHolderID="cph_01" runat="server">
     <style>
         .div_table { display:table; width:100%; }
