@@ -1,5 +1,4 @@
 '// Stand-in for the HelpersObnorelPublic library: scripts and styles into the current page's head, SQL on MariaDB through MySqlConnector.
-Imports System.Web
 Imports System.Web.UI
 Imports MySqlConnector
 

@@ -1,5 +1,4 @@
 '// Stand-in for the larger program's sign-in: signin.axd?GUID=...&ReturnUrl=... signs that agent in, then goes on to ReturnUrl.
-Imports System.Web
 
 Public Class SignIn
     Implements IHttpHandler, SessionState.IRequiresSessionState

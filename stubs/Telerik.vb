@@ -1,5 +1,4 @@
 '// Stand-in for Telerik.Web.UI (Telerik UI for ASP.NET AJAX): the RadGrid members that the site calls, drawn as a plain table.
-Imports System.Web
 Imports System.Web.UI
 
 Namespace Telerik.Web.UI

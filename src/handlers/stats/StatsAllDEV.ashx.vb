@@ -1,4 +1,3 @@
-Imports System.Web
 Imports MySqlConnector
 
 Public Class handlers_stats_StatsAllDEV
