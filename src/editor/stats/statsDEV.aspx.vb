@@ -12,6 +12,7 @@ Public Class editor_stats_statsDEV
     Protected WithEvents hid_schemeGUID As HiddenField
 
     Protected vars As SessionVars
+    Private pCounters As List(Of AutoprovLibs.v2017.Structures.StatsLicensesCounters)
     Private pPageInitialized As Boolean = False
 
 
@@ -52,16 +53,17 @@ Public Class editor_stats_statsDEV
     End Sub
 
     Protected Sub rGrid_NeedDataSource(source As Object, e As GridNeedDataSourceEventArgs) Handles rGrid.NeedDataSource
-        rGrid.DataSource = AutoprovLibs.v2017.Queries.Stats.GetLicenseCounters(True, hid_schemeGUID.Value)
+        rGrid.DataSource = pCounters
     End Sub
 
-    '//il campo nascosto ha il suo valore dal Load in poi
+    '//il campo nascosto ha il suo valore dal Load in poi: i contatori servono alla griglia e al titolo del grafico
     Private Sub editor_stats_statsDEV_Load(sender As Object, e As EventArgs) Handles Me.Load
+        pCounters = AutoprovLibs.v2017.Queries.Stats.GetLicenseCounters(True, hid_schemeGUID.Value)
         Dim sb As New Text.StringBuilder
         Dim NL As String = Environment.NewLine
         Dim url As String = Me.ResolveUrl("~/handlers/stats/StatsAllDEV.ashx?SchemeGUID=") & HttpUtility.UrlEncode(hid_schemeGUID.Value)
         Dim schemeDesc As String = ""
-        For Each row As AutoprovLibs.v2017.Structures.StatsLicensesCounters In AutoprovLibs.v2017.Queries.Stats.GetLicenseCounters(True, hid_schemeGUID.Value)
+        For Each row As AutoprovLibs.v2017.Structures.StatsLicensesCounters In pCounters
             schemeDesc = row.SchemeDescription
         Next
 
