@@ -34,6 +34,7 @@ Public Class SiteTests
         Assert.Contains("schemeDescs.push({ SchemeGUID:'t-b', SchemeDesc:'Test \u0027B\u0027' });", html)
         Assert.DoesNotContain("SchemeGUID:'t-c'", html)
         Assert.Contains("url: '/handlers/stats/StatsAllDEV.ashx'", html)
+        Assert.Contains("schema: {", html)
     End Sub
 
     <Theory>

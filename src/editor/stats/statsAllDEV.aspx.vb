@@ -124,7 +124,7 @@ Public Class editor_stats_statsAllDEV
         sb.Append(NL & "    },")
         ' Grouping by SchemeGUID gives one series per scheme, with group.value holding that GUID.
         sb.Append(NL & "    group: { field: 'SchemeGUID' },")
-        sb.Append(NL & "    scheme: {")
+        sb.Append(NL & "    schema: {")
         sb.Append(NL & "        model: {")
         sb.Append(NL & "            fields: {")
         sb.Append(NL & "                PollsDate: { type: 'date' }")
