@@ -25,7 +25,7 @@ Public Class editor_stats_statsAllDEV
     Private pGridCols As New List(Of TelerikGridStateMng.GridColumn)
 
 
-    Private Sub editor_stats_statsDEV_Init(sender As Object, e As EventArgs) Handles Me.Init
+    Private Sub editor_stats_statsAllDEV_Init(sender As Object, e As EventArgs) Handles Me.Init
         _initPage()
     End Sub
 
