@@ -45,9 +45,6 @@ Public Class editor_stats_statsAllDEV
             Response.Redirect("../../editor/builder/error.aspx")
         End If
 
-        With vars.agent
-        End With
-
         '//carico gli script
         HelpersObnorelPublic.Scripts.RegisterFileHeader(Me.Page, "~/js/kendo.all.min.js", False)
 
