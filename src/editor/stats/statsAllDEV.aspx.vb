@@ -80,8 +80,7 @@ Public Class editor_stats_statsAllDEV
 
         ' The grid raises this whenever it needs rows, such as on sorting, so the counters are
         ' queried again each time.
-        Dim data As List(Of AutoprovLibs.v2017.Structures.StatsLicensesCounters) = AutoprovLibs.v2017.Queries.Stats.GetLicenseCounters(True, Nothing)
-        rGrid.DataSource = data
+        rGrid.DataSource = AutoprovLibs.v2017.Queries.Stats.GetLicenseCounters(True, Nothing)
 
     End Sub
 
