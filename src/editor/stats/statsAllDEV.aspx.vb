@@ -33,8 +33,8 @@ Public Class editor_stats_statsAllDEV
     Private Sub _initPage()
         '//init page
         If pPageInitialized Then Return
-        ' The flag is set before any work so that the nested _initPage call below, and the call
-        ' from rGrid_Init, return at once and scripts are registered only once per request.
+        ' The flag is set before any work so that the second call, from the page's or the grid's
+        ' Init, returns at once and scripts are registered only once per request.
         pPageInitialized = True
 
         '//recupero le variabili di sessione
@@ -52,8 +52,6 @@ Public Class editor_stats_statsAllDEV
         HelpersObnorelPublic.Styles.RegisterStyleFile(Me.Page, Consts.URLs.CSS.kendoCommon, False)
         HelpersObnorelPublic.Styles.RegisterStyleFile(Me.Page, Consts.URLs.CSS.kendoSilver, False)
 
-        ' This returns at once because the flag is already set.
-        _initPage()
         LoadJS_Chart2()
     End Sub
 
